@@ -152,6 +152,7 @@ Public Class Form1
 
         Try
             _DataTable = JK_Plik_CSV_to_DataTable(OpenFileDialog1.FileName, _Encoding_Enum.UTF8, True, ",", True)
+            pierwotna_nazwa_Pliku = Path.GetFileNameWithoutExtension(OpenFileDialog1.FileName)
             oo()
             ' Export is enabled only after the CSV parsed without an exception.
             Button_Zapisz.Enabled = True
