@@ -193,12 +193,19 @@ Public Class Form1Testy
     <Fact>
     Public Sub Konfiguracja_zmienia_format_pliku()
         Uruchom()
-        Odpowiedzi.Enqueue(Sub(D)
-                               Znajdz(Of ComboBox)(D, Function(C) C.Tag = "Format pliku").SelectedItem = "do kwietnia 2024"
-                               Kliknij(D, "Zapisz")
-                           End Sub)
-        Okno._Form_Opcje.Items.Cast(Of ToolStripItem).First(Function(I) I.Text = "Konfiguracja").PerformClick()
-        Assert.Equal("do kwietnia 2024", Okno.format_pliku)
+        Dim Konfiguracja = Okno._Form_Opcje.Items.Cast(Of ToolStripItem).First(Function(I) I.Text = "Konfiguracja")
+        Dim Wybory As ComboBox() = Nothing
+        For Each Przycisk In {"Anuluj", "Zapisz"}
+            Odpowiedzi.Enqueue(Sub(D)
+                                   Wybory = D.Controls.Find("TLP_Parametry", True)(0).Controls.OfType(Of ComboBox).ToArray()
+                                   Wybory.Last().SelectedItem = "do kwietnia 2024"
+                                   Kliknij(D, Przycisk)
+                               End Sub)
+            Konfiguracja.PerformClick()
+            Assert.Equal(If(Przycisk = "Anuluj", "od maja 2024", "do kwietnia 2024"), Okno.format_pliku)
+        Next
+        Assert.Equal({"Nie", "tak", "do kwietnia 2024"}, Wybory.Select(Function(C) C.Text))
+        Assert.Equal({"do kwietnia 2024", "od maja 2024"}, Wybory.Last().Items.Cast(Of String))
         Uruchom()
         Assert.Equal("do kwietnia 2024", Okno.format_pliku)
 
