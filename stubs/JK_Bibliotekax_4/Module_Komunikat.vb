@@ -17,12 +17,13 @@ Public Module Module_Komunikat
     ''' </summary>
     Public Sub JK_Komunikat(Tlo As _Tlo, Ikona As _Ikona, Optional Tytul As String = "", Optional Tekst As String = "")
         If Ikona = _Ikona.Ikona_Blad16 Then
+            Dim Wiersz = Tekst.Replace("|", " ")
             If _Bledy_Do_Logu Then
-                File.AppendAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "JK_Bledy.log"), Format(Now, "yyyy-MM-dd HH:mm:ss") & " " & Tekst.Replace("|", " ") & vbCrLf)
+                File.AppendAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "JK_Bledy.log"), Format(Now, "yyyy-MM-dd HH:mm:ss") & " " & Wiersz & vbCrLf)
             End If
             If _Bledy_Do_Statusu Then
                 For Each Forma In Application.OpenForms.OfType(Of Form_Pusta)()
-                    Forma.TSL_Status.Text = Tekst.Replace("|", " ")
+                    Forma.TSL_Status.Text = Wiersz
                 Next
             End If
             If Not _Bledy_Do_Komunikatu Then Exit Sub
