@@ -281,126 +281,136 @@ Public Class Form1
 
             Dim encoding As System.Text.Encoding = System.Text.Encoding.GetEncoding("UTF-8")
 
-            Dim plik_eksport_XML As IO.TextWriter = New IO.StreamWriter(JK_LastChar(sfd.SelectedPath, "\") & "Plik " & pierwotna_nazwa_Pliku & " eksport dnia " & Format(Now, "yyy-MM-dd HH-mm-ss") & ".xml".ToString, False, encoding)
-            plik_eksport_XML.WriteLine("<?xml version=""1.0"" encoding=""UTF-8""?>")
-            plik_eksport_XML.WriteLine("<tns:JPK xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:tns=""http://jpk.mf.gov.pl/wzor/2017/11/13/1113/"" xmlns:etd=""http://crd.gov.pl/xml/schematy/dziedzinowe/mf/2016/01/25/eD/DefinicjeTypy/"">")
-            plik_eksport_XML.WriteLine("<tns:Naglowek>")
-            plik_eksport_XML.WriteLine("<tns:KodFormularza wersjaSchemy=""1-1"" kodSystemowy=""JPK_VAT (3)"">JPK_VAT</tns:KodFormularza>")
-            plik_eksport_XML.WriteLine("<tns:WariantFormularza>3</tns:WariantFormularza>")
-            plik_eksport_XML.WriteLine("<tns:CelZlozenia>0</tns:CelZlozenia>")
-            plik_eksport_XML.WriteLine("<tns:DataWytworzeniaJPK>" & Format(Now, "yyyy-MM-ddTHH:mm:ss") & "</tns:DataWytworzeniaJPK>")
-            plik_eksport_XML.WriteLine("<tns:DataOd>" & Data_Od & "</tns:DataOd>")
-            plik_eksport_XML.WriteLine("<tns:DataDo>" & Data_Do & "</tns:DataDo>")
-            plik_eksport_XML.WriteLine("<tns:NazwaSystemu>Comarch ERP Optima (" & NazwaPliku & ")</tns:NazwaSystemu>")
-            plik_eksport_XML.WriteLine("</tns:Naglowek>")
+            Dim plik_eksport_XML As IO.TextWriter = Nothing
+            Try
+                plik_eksport_XML = New IO.StreamWriter(JK_LastChar(sfd.SelectedPath, "\") & "Plik " & pierwotna_nazwa_Pliku & " eksport dnia " & Format(Now, "yyy-MM-dd HH-mm-ss") & ".xml".ToString, False, encoding)
+                plik_eksport_XML.WriteLine("<?xml version=""1.0"" encoding=""UTF-8""?>")
+                plik_eksport_XML.WriteLine("<tns:JPK xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:tns=""http://jpk.mf.gov.pl/wzor/2017/11/13/1113/"" xmlns:etd=""http://crd.gov.pl/xml/schematy/dziedzinowe/mf/2016/01/25/eD/DefinicjeTypy/"">")
+                plik_eksport_XML.WriteLine("<tns:Naglowek>")
+                plik_eksport_XML.WriteLine("<tns:KodFormularza wersjaSchemy=""1-1"" kodSystemowy=""JPK_VAT (3)"">JPK_VAT</tns:KodFormularza>")
+                plik_eksport_XML.WriteLine("<tns:WariantFormularza>3</tns:WariantFormularza>")
+                plik_eksport_XML.WriteLine("<tns:CelZlozenia>0</tns:CelZlozenia>")
+                plik_eksport_XML.WriteLine("<tns:DataWytworzeniaJPK>" & Format(Now, "yyyy-MM-ddTHH:mm:ss") & "</tns:DataWytworzeniaJPK>")
+                plik_eksport_XML.WriteLine("<tns:DataOd>" & Data_Od & "</tns:DataOd>")
+                plik_eksport_XML.WriteLine("<tns:DataDo>" & Data_Do & "</tns:DataDo>")
+                plik_eksport_XML.WriteLine("<tns:NazwaSystemu>Comarch ERP Optima (" & NazwaPliku & ")</tns:NazwaSystemu>")
+                plik_eksport_XML.WriteLine("</tns:Naglowek>")
 
-            plik_eksport_XML.WriteLine("<tns:Podmiot1>")
-            ' Spaces and dashes are removed; if the first two characters are not numeric they are
-            ' taken as a prefix and dropped, e.g. "XX 12-34" becomes "1234".
-            plik_eksport_XML.WriteLine("<tns:NIP>" & IIf(IsNumeric(Mid(Nazwa_Firmy.ToString.Replace(" ", "").Replace("-", ""), 1, 2)) = False, Mid(Nazwa_Firmy.ToString.Replace(" ", "").Replace("-", ""), 3, 50), Nazwa_Firmy.ToString.Replace(" ", "").Replace("-", "")) & "</tns:NIP>")
-            plik_eksport_XML.WriteLine("<tns:PelnaNazwa>" & Nazwa_Firmy_Nazwa.Trim & "</tns:PelnaNazwa>")
-            plik_eksport_XML.WriteLine("</tns:Podmiot1>")
+                plik_eksport_XML.WriteLine("<tns:Podmiot1>")
+                ' Spaces and dashes are removed; if the first two characters are not numeric they are
+                ' taken as a prefix and dropped, e.g. "XX 12-34" becomes "1234".
+                plik_eksport_XML.WriteLine("<tns:NIP>" & IIf(IsNumeric(Mid(Nazwa_Firmy.ToString.Replace(" ", "").Replace("-", ""), 1, 2)) = False, Mid(Nazwa_Firmy.ToString.Replace(" ", "").Replace("-", ""), 3, 50), Nazwa_Firmy.ToString.Replace(" ", "").Replace("-", "")) & "</tns:NIP>")
+                plik_eksport_XML.WriteLine("<tns:PelnaNazwa>" & Security.SecurityElement.Escape(Nazwa_Firmy_Nazwa.Trim) & "</tns:PelnaNazwa>")
+                plik_eksport_XML.WriteLine("</tns:Podmiot1>")
 
 
-            ' LP counts only rows actually written, so numbering stays 1..n without gaps and also
-            ' gives LiczbaWierszySprzedazy.
-            Dim LP As Integer = 0
-            Dim Prev_Dzien_NetTot As Double = 0
-            Dim LP_Podsumowanie As Integer = 0
-            Dim Prev_Dzien_NetTot_Podsumowanie_Podatek_Nalezny As Double = 0
+                ' LP counts only rows actually written, so numbering stays 1..n without gaps and also
+                ' gives LiczbaWierszySprzedazy.
+                Dim LP As Integer = 0
+                Dim Prev_Dzien_NetTot As Double = 0
+                Dim LP_Podsumowanie As Integer = 0
+                Dim Prev_Dzien_NetTot_Podsumowanie_Podatek_Nalezny As Double = 0
 
-            For Each row As DataRow In Zaznaczone_Wiersze
-                Dim Pomijamy_Paragony As Boolean = False
+                For Each row As DataRow In Zaznaczone_Wiersze
+                    Dim Pomijamy_Paragony As Boolean = False
 
-                ' With the checkbox on, rows whose NIP is empty after removing spaces and dashes
-                ' are left out entirely and do not advance LP.
-                If CheckBox_PomijajParagony.Checked = True And row(Nazwa_NIPOdbiorcy).ToString.Replace(" ", "").Replace("-", "").Trim = "" Then
-                    Pomijamy_Paragony = True
-                End If
+                    ' With the checkbox on, rows whose NIP is empty after removing spaces and dashes
+                    ' are left out entirely and do not advance LP.
+                    If CheckBox_PomijajParagony.Checked = True And row(Nazwa_NIPOdbiorcy).ToString.Replace(" ", "").Replace("-", "").Trim = "" Then
+                        Pomijamy_Paragony = True
+                    End If
 
-                If Pomijamy_Paragony = False Then
+                    If Pomijamy_Paragony = False Then
 
-                    ' A row is skipped here only when both net and VAT are DBNull.
-                    If Not (IsDBNull(row(Nazwa_Netto)) And IsDBNull(row(Nazwa_Vat))) Then
-                        If row(Nazwa_Netto).ToString.Trim > "0" And row(Nazwa_Vat).ToString.Trim <> "" Then
+                        ' A row is skipped here only when both net and VAT are DBNull.
+                        If Not (IsDBNull(row(Nazwa_Netto)) And IsDBNull(row(Nazwa_Vat))) Then
+                            If row(Nazwa_Netto).ToString.Trim <> "" AndAlso CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")) > 0 And row(Nazwa_Vat).ToString.Trim <> "" Then
 
-                            Dim Data = Format(JK_Data_Parse(row(Nazwa_Data), ""), "yyyy-MM-dd")
+                                Dim Data = Format(JK_Data_Parse(row(Nazwa_Data), ""), "yyyy-MM-dd")
 
-                            ' Both sides are yyyy-MM-dd strings, so string order here is date
-                            ' order.
-                            If Data >= Data_Od And Data <= Format(CDate(Data_Do), "yyyy-MM-dd 99:99:99") Then
+                                ' Both sides are yyyy-MM-dd strings, so string order here is date
+                                ' order.
+                                If Data >= Data_Od And Data <= Format(CDate(Data_Do), "yyyy-MM-dd 99:99:99") Then
 
-                                JK_Progres.Label.Text = "Eksport dokumentu: " & row(Nazwa_Dokument)
-                                Application.DoEvents()
+                                    JK_Progres.Label.Text = "Eksport dokumentu: " & row(Nazwa_Dokument)
+                                    Application.DoEvents()
 
-                                LP = LP + 1
+                                    LP = LP + 1
 
-                                plik_eksport_XML.WriteLine("<tns:SprzedazWiersz>")
-                                plik_eksport_XML.WriteLine("<tns:LpSprzedazy>" & LP & "</tns:LpSprzedazy>")
-                                ' An empty NIP, after removing spaces and dashes, is written as
-                                ' "brak".
-                                plik_eksport_XML.WriteLine("<tns:NrKontrahenta>" & IIf(row(Nazwa_NIPOdbiorcy).ToString.Replace(" ", "").Replace("-", "").Trim = "", "brak", row(Nazwa_NIPOdbiorcy).ToString.Replace(" ", "").Replace("-", "").Trim) & "</tns:NrKontrahenta>")
-                                ' Text is written into the XML unescaped, so a bare "&" would make
-                                ' the file malformed; it is replaced with a space.
-                                plik_eksport_XML.WriteLine("<tns:NazwaKontrahenta>" & row(Nazwa_Odbiorca).ToString.Trim.Replace("&", " ") & "</tns:NazwaKontrahenta>")
-                                ' When the recipient address is empty, the pickup address column
-                                ' is used instead.
-                                plik_eksport_XML.WriteLine("<tns:AdresKontrahenta>" & IIf(row(Nazwa_AdresOdbiorcy).ToString.Trim = "", row(Nazwa_AdresOdbioru).ToString.Trim.Replace("&", " "), row(Nazwa_AdresOdbiorcy).ToString.Trim.Replace("&", " ")) & "</tns:AdresKontrahenta>")
-                                plik_eksport_XML.WriteLine("<tns:DowodSprzedazy>" & row(Nazwa_Dokument) & "</tns:DowodSprzedazy>")
-                                plik_eksport_XML.WriteLine("<tns:DataWystawienia>" & Data & "</tns:DataWystawienia>")
-                                plik_eksport_XML.WriteLine("<tns:DataSprzedazy>" & Data & "</tns:DataSprzedazy>")
+                                    plik_eksport_XML.WriteLine("<tns:SprzedazWiersz>")
+                                    plik_eksport_XML.WriteLine("<tns:LpSprzedazy>" & LP & "</tns:LpSprzedazy>")
+                                    ' An empty NIP, after removing spaces and dashes, is written as
+                                    ' "brak".
+                                    plik_eksport_XML.WriteLine("<tns:NrKontrahenta>" & IIf(row(Nazwa_NIPOdbiorcy).ToString.Replace(" ", "").Replace("-", "").Trim = "", "brak", row(Nazwa_NIPOdbiorcy).ToString.Replace(" ", "").Replace("-", "").Trim) & "</tns:NrKontrahenta>")
+                                    ' An "&" is replaced with a space; the text is then escaped for
+                                    ' XML.
+                                    plik_eksport_XML.WriteLine("<tns:NazwaKontrahenta>" & Security.SecurityElement.Escape(row(Nazwa_Odbiorca).ToString.Trim.Replace("&", " ")) & "</tns:NazwaKontrahenta>")
+                                    ' When the recipient address is empty, the pickup address column
+                                    ' is used instead.
+                                    plik_eksport_XML.WriteLine("<tns:AdresKontrahenta>" & Security.SecurityElement.Escape(IIf(row(Nazwa_AdresOdbiorcy).ToString.Trim = "", row(Nazwa_AdresOdbioru).ToString.Trim.Replace("&", " "), row(Nazwa_AdresOdbiorcy).ToString.Trim.Replace("&", " "))) & "</tns:AdresKontrahenta>")
+                                    plik_eksport_XML.WriteLine("<tns:DowodSprzedazy>" & Security.SecurityElement.Escape(row(Nazwa_Dokument).ToString) & "</tns:DowodSprzedazy>")
+                                    plik_eksport_XML.WriteLine("<tns:DataWystawienia>" & Data & "</tns:DataWystawienia>")
+                                    plik_eksport_XML.WriteLine("<tns:DataSprzedazy>" & Data & "</tns:DataSprzedazy>")
 
-                                ' The VAT rate is derived as (gross / net rounded to 2 places - 1)
-                                ' * 100, e.g. net 21.31, gross 23.01 gives 1.08, so rate 8 goes to
-                                ' K_17/K_18. Rates other than 0, 5, 7, 8, 22 or 23 write no K_
-                                ' field, but the row is still written and still counted.
-                                Select Case CInt(CDbl(IIf(((Math.Round(CDbl(row(Nazwa_Brutto).ToString.Replace(".", ",")) / CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero) - 1) * 100 & "").ToString.Replace(".", ",").Trim = "", 0, ((Math.Round(CDbl(row(Nazwa_Brutto).ToString.Replace(".", ",")) / CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero) - 1) * 100 & "").ToString.Replace(".", ","))))
-                                    Case 0
-                                        plik_eksport_XML.WriteLine("<tns:K_13>" & Math.Round(CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:K_13>")
-                                    Case 5
-                                        plik_eksport_XML.WriteLine("<tns:K_15>" & Math.Round(CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:K_15>")
-                                        plik_eksport_XML.WriteLine("<tns:K_16>" & Math.Round(CDbl(row(Nazwa_Vat).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:K_16>")
-                                    Case 7, 8
-                                        plik_eksport_XML.WriteLine("<tns:K_17>" & Math.Round(CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:K_17>")
-                                        plik_eksport_XML.WriteLine("<tns:K_18>" & Math.Round(CDbl(row(Nazwa_Vat).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:K_18>")
-                                    Case 22, 23
-                                        plik_eksport_XML.WriteLine("<tns:K_19>" & Math.Round(CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:K_19>")
-                                        plik_eksport_XML.WriteLine("<tns:K_20>" & Math.Round(CDbl(row(Nazwa_Vat).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:K_20>")
-                                End Select
+                                    ' The VAT rate is derived as (gross / net rounded to 2 places - 1)
+                                    ' * 100, e.g. net 21.31, gross 23.01 gives 1.08, so rate 8 goes to
+                                    ' K_17/K_18. Rates other than 0, 5, 7, 8, 22 or 23 write no K_
+                                    ' field, but the row is still written and still counted.
+                                    Select Case CInt(CDbl(IIf(((Math.Round(CDbl(row(Nazwa_Brutto).ToString.Replace(".", ",")) / CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero) - 1) * 100 & "").ToString.Replace(".", ",").Trim = "", 0, ((Math.Round(CDbl(row(Nazwa_Brutto).ToString.Replace(".", ",")) / CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero) - 1) * 100 & "").ToString.Replace(".", ","))))
+                                        Case 0
+                                            plik_eksport_XML.WriteLine("<tns:K_13>" & Math.Round(CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:K_13>")
+                                        Case 5
+                                            plik_eksport_XML.WriteLine("<tns:K_15>" & Math.Round(CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:K_15>")
+                                            plik_eksport_XML.WriteLine("<tns:K_16>" & Math.Round(CDbl(row(Nazwa_Vat).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:K_16>")
+                                        Case 7, 8
+                                            plik_eksport_XML.WriteLine("<tns:K_17>" & Math.Round(CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:K_17>")
+                                            plik_eksport_XML.WriteLine("<tns:K_18>" & Math.Round(CDbl(row(Nazwa_Vat).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:K_18>")
+                                        Case 22, 23
+                                            plik_eksport_XML.WriteLine("<tns:K_19>" & Math.Round(CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:K_19>")
+                                            plik_eksport_XML.WriteLine("<tns:K_20>" & Math.Round(CDbl(row(Nazwa_Vat).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:K_20>")
+                                    End Select
 
-                                ' The control total adds each row's VAT after the same 2-place
-                                ' rounding used in the K_ fields, including rows whose rate
-                                ' matched no case.
-                                Prev_Dzien_NetTot = Prev_Dzien_NetTot + Math.Round(CDbl(row(Nazwa_Vat).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero)
+                                    ' The control total adds each row's VAT after the same 2-place
+                                    ' rounding used in the K_ fields, including rows whose rate
+                                    ' matched no case.
+                                    Prev_Dzien_NetTot = Prev_Dzien_NetTot + Math.Round(CDbl(row(Nazwa_Vat).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero)
 
-                                plik_eksport_XML.WriteLine("</tns:SprzedazWiersz>")
-                                ' Each row is flushed as soon as it is written.
-                                plik_eksport_XML.Flush()
+                                    plik_eksport_XML.WriteLine("</tns:SprzedazWiersz>")
+                                    ' Each row is flushed as soon as it is written.
+                                    plik_eksport_XML.Flush()
 
+                                End If
                             End If
                         End If
                     End If
+                Next
+
+                ' The control section is written only when at least one row was exported; otherwise
+                ' the file holds just the header and Podmiot1.
+                If LP > 0 Then
+                    plik_eksport_XML.WriteLine("<tns:SprzedazCtrl>")
+                    plik_eksport_XML.WriteLine("<tns:LiczbaWierszySprzedazy>" & LP & "</tns:LiczbaWierszySprzedazy>")
+                    plik_eksport_XML.WriteLine("<tns:PodatekNalezny>" & Math.Round(Prev_Dzien_NetTot, 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:PodatekNalezny>")
+                    plik_eksport_XML.WriteLine("</tns:SprzedazCtrl>")
                 End If
-            Next
 
-            ' The control section is written only when at least one row was exported; otherwise
-            ' the file holds just the header and Podmiot1.
-            If LP > 0 Then
-                plik_eksport_XML.WriteLine("<tns:SprzedazCtrl>")
-                plik_eksport_XML.WriteLine("<tns:LiczbaWierszySprzedazy>" & LP & "</tns:LiczbaWierszySprzedazy>")
-                plik_eksport_XML.WriteLine("<tns:PodatekNalezny>" & Math.Round(Prev_Dzien_NetTot, 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:PodatekNalezny>")
-                plik_eksport_XML.WriteLine("</tns:SprzedazCtrl>")
-            End If
+                plik_eksport_XML.WriteLine("</tns:JPK>")
+                plik_eksport_XML.Flush()
+                plik_eksport_XML.Close()
 
-            plik_eksport_XML.WriteLine("</tns:JPK>")
-            plik_eksport_XML.Flush()
-            plik_eksport_XML.Close()
+                JK_Progres_Ukryj(JK_Progres)
+                Button_Zapisz.Enabled = False
+                Me.Enabled = True
 
-            JK_Progres_Ukryj(JK_Progres)
-            Button_Zapisz.Enabled = False
-            Me.Enabled = True
-
-            JK_Komunikat(_Tlo._Informacyjny, _Ikona.Ikona_Informacja16, , "||Zakończono eksport dokumentów.||Dokumenty zapisano w " & JK_LastChar(sfd.SelectedPath, "\"))
+                JK_Komunikat(_Tlo._Informacyjny, _Ikona.Ikona_Informacja16, , "||Zakończono eksport dokumentów.||Dokumenty zapisano w " & JK_LastChar(sfd.SelectedPath, "\"))
+            Catch ex As Exception
+                ' A folder that cannot be written or a row that does not convert ends the export:
+                ' the file is closed, the form enabled again and the error reported.
+                If plik_eksport_XML IsNot Nothing Then plik_eksport_XML.Close()
+                JK_Progres_Ukryj(JK_Progres)
+                Me.Enabled = True
+                JK_Komunikat(_Tlo._Ostrzezenie, _Ikona.Ikona_Blad16, "Błąd", ex.Message)
+            End Try
         End If
     End Sub
 

@@ -80,13 +80,18 @@ Public Class Form1Testy
         Okno.Button_Wczytaj.PerformClick()
     End Sub
 
-    ' Chooses the test's folder in the folder dialog, accepts the closing message and reads the file.
-    Private Function Eksportuj() As XDocument
+    ' Chooses the test's folder in the folder dialog.
+    Private Sub Wybierz_Folder()
         Odpowiedzi.Enqueue(Sub(D)
                                Dim Drzewo = Znajdz(Of TreeView)(D, Function(T) True)
                                Drzewo.GetType().GetMethod("SetSelectedPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Drzewo, {Folder})
                                Kliknij(D, "OK")
                            End Sub)
+    End Sub
+
+    ' Exports into the test's folder, accepts the closing message and reads the file.
+    Private Function Eksportuj() As XDocument
+        Wybierz_Folder()
         Odpowiedzi.Enqueue(Sub(D) Kliknij(D, "OK"))
         Okno.Button_Zapisz.PerformClick()
         Dim Plik = Assert.Single(Directory.GetFiles(Folder, "*.xml"))
@@ -103,14 +108,15 @@ Public Class Form1Testy
     Private Const Maj As String = "Numer faktury,Data,Nabywca,NIP nabywcy,Adres odbiorcy,Wprowadź adres odbioru,Cena przejazdu (bez VAT),VAT,Cena przejazdu,Nazwa spółki,NIP spółki do celów VAT"
 
     ' Rates 23, 8, 0 and 12 %, three date forms, a row without NIP and with no recipient address,
-    ' a buyer with "&", and a row after the 10th.
+    ' a buyer and a company with "&", a row after the 10th and one with a net of "0,00".
     Private Function Plik_Maj() As String
         Return Plik_CSV(Maj,
-            "F/1," & Miesiac & "-02,Alfa & Beta,123-456-32-18,""ul. Długa 1, Warszawa"",ul. Krótka 2,""100,00"",""23,00"",""123,00"",Przewozy Sp. z o.o.,PL 525-000-00-00",
-            "F/2," & Miesiac & "-03 14:22:00,Gamma,PL 526-000-12-46,ul. Leśna 4,,""21,31"",""1,70"",""23,01"",Przewozy Sp. z o.o.,PL 525-000-00-00",
-            "F/3,03." & Format(Today, "MM.yyyy") & ",Jan Kowalski,,,ul. Polna 3,""50,00"",""0,00"",""50,00"",Przewozy Sp. z o.o.,PL 525-000-00-00",
-            "F/4," & Miesiac & "-05,Delta,111-222-33-44,ul. Wąska 5,,""10,00"",""1,20"",""11,20"",Przewozy Sp. z o.o.,PL 525-000-00-00",
-            "F/5," & Miesiac & "-15,Epsilon,555-666-77-88,ul. Szeroka 6,,""40,00"",""9,20"",""49,20"",Przewozy Sp. z o.o.,PL 525-000-00-00")
+            "F/1," & Miesiac & "-02,Alfa & Beta,123-456-32-18,""ul. Długa 1, Warszawa"",ul. Krótka 2,""100,00"",""23,00"",""123,00"",Przewozy & Syn Sp. z o.o.,PL 525-000-00-00",
+            "F/2," & Miesiac & "-03 14:22:00,Gamma,PL 526-000-12-46,ul. Leśna 4,,""21,31"",""1,70"",""23,01"",Przewozy & Syn Sp. z o.o.,PL 525-000-00-00",
+            "F/3,03." & Format(Today, "MM.yyyy") & ",Jan Kowalski,,,ul. Polna 3,""50,00"",""0,00"",""50,00"",Przewozy & Syn Sp. z o.o.,PL 525-000-00-00",
+            "F/4," & Miesiac & "-05,Delta,111-222-33-44,ul. Wąska 5,,""10,00"",""1,20"",""11,20"",Przewozy & Syn Sp. z o.o.,PL 525-000-00-00",
+            "F/5," & Miesiac & "-15,Epsilon,555-666-77-88,ul. Szeroka 6,,""40,00"",""9,20"",""49,20"",Przewozy & Syn Sp. z o.o.,PL 525-000-00-00",
+            "F/6," & Miesiac & "-06,Zeta,666-777-88-99,ul. Krucza 8,,""0,00"",""0,00"",""0,00"",Przewozy & Syn Sp. z o.o.,PL 525-000-00-00")
     End Function
 
     <Fact>
@@ -130,7 +136,7 @@ Public Class Form1Testy
         Uruchom()
         Wczytaj(Plik_Maj())
         Dim Siatka = Kontrolka(Of DataGridView)("DGV_Dok")
-        Assert.Equal(5, Siatka.Rows.Count)
+        Assert.Equal(6, Siatka.Rows.Count)
         Dim Wiersz = Siatka.Rows(0).Cells
         Assert.Equal({"F/1", Miesiac & "-02", "123-456-32-18", "Alfa & Beta", "100,00", "23,00", "123,00"},
                      {"DGV_Dok_NumerPelny", "DGV_Dok_DataDok", "DGV_Dok_NIP", "DGV_Dok_Kontrahent", "DGV_Dok_Netto", "DGV_Dok_VAT", "DGV_Dok_Brutto"}.Select(Function(K) CStr(Wiersz(K).Value)))
@@ -157,7 +163,7 @@ Public Class Form1Testy
         Wczytaj(Plik_Maj())
         Dim Xml = Eksportuj()
         Assert.Equal({Miesiac & "-01", Miesiac & "-10"}, {Pola(Xml, "DataOd")(0), Pola(Xml, "DataDo")(0)})
-        Assert.Equal({"5250000000", "Przewozy Sp. z o.o."}, {Pola(Xml, "NIP")(0), Pola(Xml, "PelnaNazwa")(0)})
+        Assert.Equal({"5250000000", "Przewozy & Syn Sp. z o.o."}, {Pola(Xml, "NIP")(0), Pola(Xml, "PelnaNazwa")(0)})
         Assert.Equal({"1", "2", "3", "4"}, Pola(Xml, "LpSprzedazy"))
         Assert.Equal({"1234563218", "PL5260001246", "brak", "1112223344"}, Pola(Xml, "NrKontrahenta"))
         Assert.Equal("Alfa   Beta", Pola(Xml, "NazwaKontrahenta")(0))
@@ -166,6 +172,19 @@ Public Class Form1Testy
         Assert.Equal({"100", "23", "21.31", "1.7", "50"}, {"K_19", "K_20", "K_17", "K_18", "K_13"}.SelectMany(Function(K) Pola(Xml, K)))
         Assert.Equal(5, Xml.Descendants().Count(Function(E) E.Name.LocalName.StartsWith("K_")))
         Assert.Equal({"4", "25.9"}, {Pola(Xml, "LiczbaWierszySprzedazy")(0), Pola(Xml, "PodatekNalezny")(0)})
+    End Sub
+
+    <Fact>
+    Public Sub Eksport_przerwany_blednym_wierszem_zwalnia_plik_i_okno()
+        Uruchom()
+        Wczytaj(Plik_CSV(Maj, "F/1," & Miesiac & "-02,Alfa,123-456-32-18,ul. Długa 1,,""100,00"",""23,00"",""sto"",Przewozy,PL 525-000-00-00"))
+        Wybierz_Folder()
+        Okno.Button_Zapisz.PerformClick()
+        Assert.True(Okno.Enabled)
+        Assert.True(Okno.Button_Zapisz.Enabled)
+        Assert.NotEqual("", Okno.TSL_Status.Text)
+        Assert.DoesNotContain(Komunikaty, Function(K) K.Contains("Zakończono"))
+        File.Open(Assert.Single(Directory.GetFiles(Folder, "*.xml")), FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose()
     End Sub
 
     <Fact>
