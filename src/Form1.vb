@@ -154,8 +154,9 @@ Public Class Form1
             _DataTable = JK_Plik_CSV_to_DataTable(OpenFileDialog1.FileName, _Encoding_Enum.UTF8, True, ",", True)
             pierwotna_nazwa_Pliku = Path.GetFileNameWithoutExtension(OpenFileDialog1.FileName)
             oo()
-            ' Export is enabled only after the CSV parsed without an exception.
-            Button_Zapisz.Enabled = True
+            ' Export is enabled only after the CSV parsed without an exception into at least one
+            ' row, as the export reads the first row.
+            Button_Zapisz.Enabled = _DataTable.Rows.Count > 0
 
             My.Application.DoEvents()
 
@@ -225,8 +226,8 @@ Public Class Form1
         Select Case format_pliku
             Case "do kwietnia 2024"
                 Nazwa_Firmy = Licencja_NIP
-                ' The company name comes from the first row, so an empty table throws here; in the
-                ' older layout the NIP comes from the licence instead.
+                ' The company name comes from the first row; in the older layout the NIP comes from
+                ' the licence instead.
                 Nazwa_Firmy_Nazwa = _DataTable.Rows(0)("Nazwa Firmy (Kierowca)") & ""
 
                 Nazwa_Dokument = "Numer faktury"
