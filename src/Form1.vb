@@ -209,8 +209,8 @@ Public Class Form1
     ''' </summary>
     Private Sub Zapisz_PLIK()
 
+        Dim NIP_Firmy As String = ""
         Dim Nazwa_Firmy As String = ""
-        Dim Nazwa_Firmy_Nazwa As String = ""
         Dim Nazwa_Dokument As String = ""
         Dim Nazwa_Data As String = ""
         Dim Nazwa_Odbiorca As String = ""
@@ -225,10 +225,10 @@ Public Class Form1
         ' empty.
         Select Case format_pliku
             Case "do kwietnia 2024"
-                Nazwa_Firmy = Licencja_NIP
+                NIP_Firmy = Licencja_NIP
                 ' The company name comes from the first row; in the older layout the NIP comes from
                 ' the licence instead.
-                Nazwa_Firmy_Nazwa = _DataTable.Rows(0)("Nazwa Firmy (Kierowca)") & ""
+                Nazwa_Firmy = _DataTable.Rows(0)("Nazwa Firmy (Kierowca)") & ""
 
                 Nazwa_Dokument = "Numer faktury"
                 Nazwa_Data = "Data"
@@ -241,8 +241,8 @@ Public Class Form1
                 Nazwa_Brutto = "Cena brutto"
             Case "od maja 2024"
                 ' In the newer layout both NIP and company name come from the first row.
-                Nazwa_Firmy = _DataTable.Rows(0)("NIP spółki do celów VAT") & ""
-                Nazwa_Firmy_Nazwa = _DataTable.Rows(0)("Nazwa spółki") & ""
+                NIP_Firmy = _DataTable.Rows(0)("NIP spółki do celów VAT") & ""
+                Nazwa_Firmy = _DataTable.Rows(0)("Nazwa spółki") & ""
 
                 Nazwa_Dokument = "Numer faktury"
                 Nazwa_Data = "Data"
@@ -300,8 +300,8 @@ Public Class Form1
                 plik_eksport_XML.WriteLine("<tns:Podmiot1>")
                 ' Spaces and dashes are removed; if the first two characters are not numeric they are
                 ' taken as a prefix and dropped, e.g. "XX 12-34" becomes "1234".
-                plik_eksport_XML.WriteLine("<tns:NIP>" & IIf(IsNumeric(Mid(Nazwa_Firmy.ToString.Replace(" ", "").Replace("-", ""), 1, 2)) = False, Mid(Nazwa_Firmy.ToString.Replace(" ", "").Replace("-", ""), 3, 50), Nazwa_Firmy.ToString.Replace(" ", "").Replace("-", "")) & "</tns:NIP>")
-                plik_eksport_XML.WriteLine("<tns:PelnaNazwa>" & Security.SecurityElement.Escape(Nazwa_Firmy_Nazwa.Trim) & "</tns:PelnaNazwa>")
+                plik_eksport_XML.WriteLine("<tns:NIP>" & IIf(IsNumeric(Mid(NIP_Firmy.Replace(" ", "").Replace("-", ""), 1, 2)) = False, Mid(NIP_Firmy.Replace(" ", "").Replace("-", ""), 3, 50), NIP_Firmy.Replace(" ", "").Replace("-", "")) & "</tns:NIP>")
+                plik_eksport_XML.WriteLine("<tns:PelnaNazwa>" & Security.SecurityElement.Escape(Nazwa_Firmy.Trim) & "</tns:PelnaNazwa>")
                 plik_eksport_XML.WriteLine("</tns:Podmiot1>")
 
 
