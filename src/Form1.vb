@@ -308,9 +308,7 @@ Public Class Form1
                 ' LP counts only rows actually written, so numbering stays 1..n without gaps and also
                 ' gives LiczbaWierszySprzedazy.
                 Dim LP As Integer = 0
-                Dim Prev_Dzien_NetTot As Double = 0
-                Dim LP_Podsumowanie As Integer = 0
-                Dim Prev_Dzien_NetTot_Podsumowanie_Podatek_Nalezny As Double = 0
+                Dim Podatek_Nalezny As Double = 0
 
                 For Each row As DataRow In Zaznaczone_Wiersze
                     Dim Pomijamy_Paragony As Boolean = False
@@ -374,7 +372,7 @@ Public Class Form1
                                     ' The control total adds each row's VAT after the same 2-place
                                     ' rounding used in the K_ fields, including rows whose rate
                                     ' matched no case.
-                                    Prev_Dzien_NetTot = Prev_Dzien_NetTot + Math.Round(CDbl(row(Nazwa_Vat).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero)
+                                    Podatek_Nalezny = Podatek_Nalezny + Math.Round(CDbl(row(Nazwa_Vat).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero)
 
                                     plik_eksport_XML.WriteLine("</tns:SprzedazWiersz>")
                                     ' Each row is flushed as soon as it is written.
@@ -391,7 +389,7 @@ Public Class Form1
                 If LP > 0 Then
                     plik_eksport_XML.WriteLine("<tns:SprzedazCtrl>")
                     plik_eksport_XML.WriteLine("<tns:LiczbaWierszySprzedazy>" & LP & "</tns:LiczbaWierszySprzedazy>")
-                    plik_eksport_XML.WriteLine("<tns:PodatekNalezny>" & Math.Round(Prev_Dzien_NetTot, 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:PodatekNalezny>")
+                    plik_eksport_XML.WriteLine("<tns:PodatekNalezny>" & Math.Round(Podatek_Nalezny, 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:PodatekNalezny>")
                     plik_eksport_XML.WriteLine("</tns:SprzedazCtrl>")
                 End If
 
