@@ -258,8 +258,7 @@ Public Class Form1
         Dim Data_Od = Format(DateTimePicker1.Value, "yyyy-MM-dd")
         Dim Data_Do = Format(DateTimePicker2.Value, "yyyy-MM-dd")
 
-        ' This value goes only into NazwaSystemu, not into the file name.
-        Dim NazwaPliku As String = My.Application.Info.AssemblyName & "_v" & My.Application.Info.Version.ToString
+        Dim NazwaProgramu As String = My.Application.Info.AssemblyName & "_v" & My.Application.Info.Version.ToString
 
         ' Select with no filter returns all rows in table order; the date range and NIP filters
         ' are applied inside the loop.
@@ -294,7 +293,7 @@ Public Class Form1
                 plik_eksport_XML.WriteLine("<tns:DataWytworzeniaJPK>" & Format(Now, "yyyy-MM-ddTHH:mm:ss") & "</tns:DataWytworzeniaJPK>")
                 plik_eksport_XML.WriteLine("<tns:DataOd>" & Data_Od & "</tns:DataOd>")
                 plik_eksport_XML.WriteLine("<tns:DataDo>" & Data_Do & "</tns:DataDo>")
-                plik_eksport_XML.WriteLine("<tns:NazwaSystemu>Comarch ERP Optima (" & NazwaPliku & ")</tns:NazwaSystemu>")
+                plik_eksport_XML.WriteLine("<tns:NazwaSystemu>Comarch ERP Optima (" & NazwaProgramu & ")</tns:NazwaSystemu>")
                 plik_eksport_XML.WriteLine("</tns:Naglowek>")
 
                 plik_eksport_XML.WriteLine("<tns:Podmiot1>")
