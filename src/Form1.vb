@@ -283,7 +283,7 @@ Public Class Form1
 
             Dim plik_eksport_XML As IO.TextWriter = Nothing
             Try
-                plik_eksport_XML = New IO.StreamWriter(JK_LastChar(sfd.SelectedPath, "\") & "Plik " & pierwotna_nazwa_Pliku & " eksport dnia " & Format(Now, "yyy-MM-dd HH-mm-ss") & ".xml".ToString, False, encoding)
+                plik_eksport_XML = New IO.StreamWriter(JK_LastChar(sfd.SelectedPath, "\") & "Plik " & pierwotna_nazwa_Pliku & " eksport dnia " & Format(Now, "yyy-MM-dd HH-mm-ss") & ".xml", False, encoding)
                 plik_eksport_XML.WriteLine("<?xml version=""1.0"" encoding=""UTF-8""?>")
                 plik_eksport_XML.WriteLine("<tns:JPK xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:tns=""http://jpk.mf.gov.pl/wzor/2017/11/13/1113/"" xmlns:etd=""http://crd.gov.pl/xml/schematy/dziedzinowe/mf/2016/01/25/eD/DefinicjeTypy/"">")
                 plik_eksport_XML.WriteLine("<tns:Naglowek>")
