@@ -354,7 +354,7 @@ Public Class Form1
                                     ' * 100, e.g. net 21.31, gross 23.01 gives 1.08, so rate 8 goes to
                                     ' K_17/K_18. Rates other than 0, 5, 7, 8, 22 or 23 write no K_
                                     ' field, but the row is still written and still counted.
-                                    Select Case CInt(CDbl(IIf(((Math.Round(CDbl(row(Nazwa_Brutto).ToString.Replace(".", ",")) / CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero) - 1) * 100 & "").ToString.Replace(".", ",").Trim = "", 0, ((Math.Round(CDbl(row(Nazwa_Brutto).ToString.Replace(".", ",")) / CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero) - 1) * 100 & "").ToString.Replace(".", ","))))
+                                    Select Case CInt((Math.Round(CDbl(row(Nazwa_Brutto).ToString.Replace(".", ",")) / CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero) - 1) * 100)
                                         Case 0
                                             plik_eksport_XML.WriteLine("<tns:K_13>" & Math.Round(CDbl(row(Nazwa_Netto).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "</tns:K_13>")
                                         Case 5
